@@ -100,9 +100,17 @@ Namespace Oracle.DataAccess.Client
         Inherits Common.DbDataReader
         Private ReadOnly mrdr As DataTableReader
 
+        ' Rows are copied as they come: DataTable.Load would merge rows that share a key column.
         Friend Sub New(sqlRdr As IDataReader)
             Dim dtbRows As New DataTable
-            dtbRows.Load(sqlRdr)
+            Dim objValues(sqlRdr.FieldCount - 1) As Object
+            For intCol As Integer = 0 To sqlRdr.FieldCount - 1
+                dtbRows.Columns.Add(sqlRdr.GetName(intCol), sqlRdr.GetFieldType(intCol))
+            Next
+            Do While sqlRdr.Read()
+                sqlRdr.GetValues(objValues)
+                dtbRows.Rows.Add(objValues)
+            Loop
             mrdr = dtbRows.CreateDataReader()
         End Sub
 
