@@ -15,20 +15,10 @@ Public Class frmTemplate
         Public mstrFormat As String         '表示書式（日付：0000/00/00）
     End Structure
 
-    Public Structure udtSystmInfo
-        Public mstrNM As String
-        Public mstrZIPCD As String
-        Public mstrADDR1 As String
-        Public mstrADDR2 As String
-        Public mstrTEL As String
-        Public mstrFAX As String
-        Public mintHADENGYO As Integer
-    End Structure
-
     Public Event Frmプリント範囲_Out(ByVal e As Integer)
 
     Public gudt項目Data(20) As udt項目Data
-    Public gudtSystmInfo As udtSystmInfo
+    Public gudtSystmInfo As clsSYSTM.mclsSYSTM.udtSYSTM     '発注元（SYSTM）
     Public gintSyohnTenpoLock As Integer
     Public Fkey(13) As Boolean
 
