@@ -124,6 +124,7 @@ Namespace Global.clsCommDB
             Catch ex As Exception
                 psbログ出力ERR(mstrPGMID, strSQL, ex)
             End Try
+            oraCMD.Dispose()
             Return If(dtbRow.Rows.Count = 0, Nothing, dtbRow.Rows(0))
         End Function
 #End Region

@@ -217,6 +217,7 @@ Public Class frmH0204MT
             strWorkSdateDenp = ""
             strKeySdateDenp = ""
             strSdateDenp = ""
+            intRetUpDate = 0
 
             '納期日・伝票毎の文字列を連結
             For Each dtrRow In gdtbTable.Rows
@@ -270,8 +271,11 @@ Public Class frmH0204MT
             .cntsubFP_Disp(5)
             .Refresh()
         End With
-        ' The return is 0 even when some pairs failed. The result for each pair appears only in
-        ' the ListView.
+        If strMSG <> "" Then
+            MessageBox.Show(strMSG, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End If
+        ' The return is 0 even when some pairs failed. The result for each pair appears in the
+        ' ListView, and a failed SENDDATE update is also shown in the message above.
         Return 0
     End Function
 
@@ -399,7 +403,6 @@ Public Class frmH0204MT
             If intRet <> 0 Then
                 strStatus = "  × 失敗"
             End If
-            ' strSuccess is worked out, but only strStatus is added to the row.
             If intRetUpDate <> 0 Then
                 strSuccess = "  × 失敗"
             End If
@@ -409,6 +412,7 @@ Public Class frmH0204MT
                 strSuccess = " "
             End If
             .Add(strStatus)
+            .Add(strSuccess)
         End With    'With objLVItem.SubItems
     End Sub
 
@@ -626,13 +630,14 @@ Public Class frmH0204MT
                     Dim proc As Process
                     proc = New Process
                     proc.StartInfo.FileName = strFilePath
-                    proc.Start()
-
+                    ' Exited is watched before the start, so a program that ends at once still
+                    ' re-enables the template.
                     proc.EnableRaisingEvents = True
+                    AddHandler proc.Exited, AddressOf Proc_Exit
+                    proc.Start()
 
                     '  印刷ファイル呼出
                     mFrmプリント範囲.Enabled = False
-                    AddHandler proc.Exited, AddressOf Proc_Exit
                 End If
 
 
@@ -743,6 +748,7 @@ Public Class frmH0204MT
         If oraDTR IsNot Nothing AndAlso Not oraDTR.IsClosed Then
             oraDTR.Close()
         End If
+        oraADP.Dispose()
 
     End Function
 

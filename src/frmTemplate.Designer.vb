@@ -70,6 +70,7 @@ Partial Class frmTemplate
         Me.ListView1.Columns.Add("発注伝票", 100)
         Me.ListView1.Columns.Add("担当者", 80)
         Me.ListView1.Columns.Add("状態", 80)
+        Me.ListView1.Columns.Add("更新", 80)
         Me.ListView1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.ListView1.FullRowSelect = True
         Me.ListView1.Name = "ListView1"

@@ -103,13 +103,14 @@ Public Class frmTemplate
 #Region " 更新 "
     '戻り値：更新件数　エラーの時は -1
     Public Function ExecuteNonQuery(ByVal strSQL As String) As Integer
-        Dim oraCMD As New OracleCommand With {.CommandText = strSQL, .Connection = mobjCommDB.mcnnMate}
-        Try
-            Return oraCMD.ExecuteNonQuery()
-        Catch ex As Exception
-            mobjCommDB.psbログ出力ERR(gstrPGMID, strSQL, ex)
-            Return -1
-        End Try
+        Using oraCMD As New OracleCommand With {.CommandText = strSQL, .Connection = mobjCommDB.mcnnMate}
+            Try
+                Return oraCMD.ExecuteNonQuery()
+            Catch ex As Exception
+                mobjCommDB.psbログ出力ERR(gstrPGMID, strSQL, ex)
+                Return -1
+            End Try
+        End Using
     End Function
 #End Region
 

@@ -45,6 +45,7 @@ Namespace Oracle.DataAccess.Client
     End Class
 
     Public Class OracleCommand
+        Inherits ComponentModel.Component
         Public Property CommandText As String
         Public Property Connection As OracleConnection
         Public Property BindByName As Boolean

@@ -138,7 +138,7 @@ Public Class JobTests
         Dim strToday As String = Now.ToString("yyyyMMdd")
         Run({}, Sub(frm)
                     Press(frm, 12)
-                    Assert.Equal({"青果|本店|2026/12/17, 2026/12/18|1001, 1002|7|  ○ 成功", " |駅前店|2026/12/17|1003|7|  ○ 成功"},
+                    Assert.Equal({"青果|本店|2026/12/17, 2026/12/18|1001, 1002|7|  ○ 成功|  ○ 成功", " |駅前店|2026/12/17|1003|7|  ○ 成功|  ○ 成功"},
                                  frm.ListView1.Items.Cast(Of ListViewItem).Select(
                                      Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))))
                     Assert.Equal(2, Directory.GetFiles(mstrSend, "*_100.SFD").Length + Directory.GetFiles(mstrSend, "*_200.SFD").Length)
@@ -146,8 +146,15 @@ Public Class JobTests
                     '送信済は次の発注の対象外（メッセージ 15）
                     Press(frm, 12)
                     Assert.Equal("指定された範囲にデータがありません。", frm.CntFP.mcntFPstrMsg)
+                    'SENDDATE を更新できない伝票（他で変更中）：更新は × 失敗、メッセージを出す
+                    Query("INSERT INTO HACYU (KAISYA, S_DATE, TENPO, SIIRE, DENP, GYO, JAN, TANTO, KOSU) VALUES (1, 20261219, 2, 200, 1008, 1, 12, 7, 1)")
+                    Query("CREATE TRIGGER HOLD1008 BEFORE UPDATE ON HACYU WHEN OLD.DENP = 1008 BEGIN SELECT RAISE(IGNORE); END")
+                    CloseNextDialog()
+                    Press(frm, 12)
+                    Assert.EndsWith(":確認", mstrDialog)
+                    Assert.Equal("  × 失敗", frm.ListView1.Items(0).SubItems(6).Text)
                 End Sub)
-        Assert.Equal({"1001:" & strToday, "1001:" & strToday, "1002:" & strToday, "1003:" & strToday, "1004:20261201", "1005:0", "1006:0", "1007:0"},
+        Assert.Equal({"1001:" & strToday, "1001:" & strToday, "1002:" & strToday, "1003:" & strToday, "1004:20261201", "1005:0", "1006:0", "1007:0", "1008:0"},
                      Query("SELECT DENP, SENDDATE FROM HACYU ORDER BY DENP, GYO"))
         Assert.Equal({"H0204MT:" & strToday}, Query("SELECT DISTINCT PGMID, HENDATE FROM HACYU WHERE SENDDATE = " & strToday))
     End Sub
