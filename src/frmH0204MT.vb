@@ -314,7 +314,7 @@ Public Class frmH0204MT
         Dim intRet As Integer = -1
 
         Dim intPage As Short = 0, intNumPage As Short = 0, intCurrentPage As Short = 0
-        Dim woduction As Short = 1
+        Dim intReduction As Short = 1
 
         ' The name has one-second resolution, so an existing file with the same name is deleted
         ' before the export writes there.
@@ -357,7 +357,7 @@ Public Class frmH0204MT
             strSFD = strFilePath & "\" & Now.ToString("yyyyMMddHHmmss") & "_" & gdtbTable.Rows(0)("SIIRE").ToString & ".SFD"
 
             With mFrmプリント範囲
-                intRet = .AxSfwDoc1.ConvertStarFaxFile(strFileName, strSFD, intPage, intNumPage, intCurrentPage, woduction)
+                intRet = .AxSfwDoc1.ConvertStarFaxFile(strFileName, strSFD, intPage, intNumPage, intCurrentPage, intReduction)
                 ' The send is attempted only when the conversion returns 0. Otherwise the
                 ' conversion result is returned as is.
                 If intRet = 0 Then

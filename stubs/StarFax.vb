@@ -14,7 +14,7 @@ Namespace AxStarFax
         End Sub
 
         Public Function ConvertStarFaxFile(strTiff As String, strSfd As String, ByRef intPage As Short,
-                                           ByRef intNumPage As Short, ByRef intCurrentPage As Short, intProduction As Short) As Integer
+                                           ByRef intNumPage As Short, ByRef intCurrentPage As Short, intReduction As Short) As Integer
             If Not File.Exists(strTiff) Then Return -1
             File.Copy(strTiff, strSfd, True)
             Return 0
