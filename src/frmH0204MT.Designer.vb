@@ -29,13 +29,13 @@ Partial Class frmH0204MT
         '
         Me.TiffExport1.Dither = False
         '
-        'frmMT0204
+        'frmH0204MT
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(115, 26)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
-        Me.Name = "frmMT0204"
+        Me.Name = "frmH0204MT"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.TransparencyKey = System.Drawing.SystemColors.Control
         Me.ResumeLayout(False)
