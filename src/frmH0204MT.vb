@@ -381,17 +381,17 @@ Public Class frmH0204MT
 
         drwRow = gdtbTable.Rows(0)
 
-        Dim strDates() As String = udtMailInfo.strSdateDenp.Split("/"c)
+        Dim strSdateDenp() As String = udtMailInfo.strSdateDenp.Split("/"c)
 
         ' The same trailing-"/" rule applies here, so the last, empty element is skipped. An
         ' 8-digit value such as 12345678 is shown as "1234/56/78".
-        For intCol As Integer = 0 To strDates.Length - 2
+        For intCol As Integer = 0 To strSdateDenp.Length - 2
             If intCol > 0 Then
                 strDate &= ", "
                 strDenp &= ", "
             End If
-            strDate &= CInt(strDates(intCol).Substring(0, 8)).ToString("0000/00/00")
-            strDenp &= CInt(strDates(intCol).Substring(8, 8)).ToString
+            strDate &= CInt(strSdateDenp(intCol).Substring(0, 8)).ToString("0000/00/00")
+            strDenp &= CInt(strSdateDenp(intCol).Substring(8, 8)).ToString
         Next
 
         objLVItem = mFrmプリント範囲.ListView1.Items.Add(udtMailInfo.strSiireNM)    '仕入先
@@ -717,16 +717,16 @@ Public Class frmH0204MT
     End Function
 
     Public Function GetToDataTable(ByVal strSQL As String, ByRef dtbTable As DataTable) As Integer
-        Dim oraADP As OracleCommand
+        Dim oraCMD As OracleCommand
         Dim oraDTR As OracleDataReader = Nothing
         GetToDataTable = 0
-        oraADP = New OracleCommand
+        oraCMD = New OracleCommand
         ' The table is cleared first, so a failed query leaves it empty, and the caller receives
         ' -1.
         dtbTable.Clear()
 
         Try
-            With oraADP
+            With oraCMD
                 .CommandText = strSQL
                 .Connection = gobjCommDB.mcnnMate
                 ' Binding by name lets the :Pn placeholders match in any order.
@@ -736,7 +736,7 @@ Public Class frmH0204MT
                 Next
             End With
 
-            oraDTR = oraADP.ExecuteReader
+            oraDTR = oraCMD.ExecuteReader
             dtbTable.Load(oraDTR, LoadOption.OverwriteChanges)
             GetToDataTable = dtbTable.Rows.Count
 
@@ -748,7 +748,7 @@ Public Class frmH0204MT
         If oraDTR IsNot Nothing AndAlso Not oraDTR.IsClosed Then
             oraDTR.Close()
         End If
-        oraADP.Dispose()
+        oraCMD.Dispose()
 
     End Function
 
