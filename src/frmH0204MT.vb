@@ -56,7 +56,6 @@ Public Class frmH0204MT
         'オラクル情報収得クラスの作成、プロセス情報の登録
 
         Dim strMSG As String = ""
-        Dim intRet As Integer = 0
 
         Dim conf As String = System.Windows.Forms.Application.StartupPath() + "\INI\H0204MT_FAX発注.xml"
         '◆オブジェクトの生成
@@ -373,13 +372,10 @@ Public Class frmH0204MT
     Private Sub AddListView(ByVal intRet As Integer, udtMailInfo As MailInfo,
                             ByVal intRetUpDate As Integer)
         Dim objLVItem As ListViewItem
-        Dim drwRow As DataRow = Nothing
         Dim strStatus As String = "  ○ 成功"
         Dim strDenp As String = ""
         Dim strDate As String = ""
         Dim strSuccess As String = "  ○ 成功"
-
-        drwRow = gdtbTable.Rows(0)
 
         Dim strSdateDenp() As String = udtMailInfo.strSdateDenp.Split("/"c)
 
