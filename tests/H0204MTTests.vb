@@ -7,7 +7,7 @@ Imports Oracle.DataAccess.Client
 'Application.StartupPath and Command()) is set to H0204MT.exe in the tests' output folder, which
 'holds INI\ and DB\schema.sql; the shipped Setting.xml points at DB\H0204MT.db there.
 '------------------------------------------------------------------------------
-Public Class JobTests
+Public Class H0204MTTests
     Implements IDisposable
 
     <Runtime.InteropServices.DllImport("__Internal")>
